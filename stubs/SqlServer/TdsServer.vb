@@ -43,14 +43,12 @@ Module TdsServer
                         Dim file As String = Path.Combine(DataFolder, name & ".db")
                         If Not IO.File.Exists(file) Then
                             WriteError(w, 4060, 11, "Cannot open database """ & name & """ requested by the login. The login failed.")
-                            WriteDone(w, 2, 0)
                             Send(s, w)
                             Exit Do
                         End If
                         db = New SqliteConnection("Data Source=" & file)
                         db.Open()
-                        Dim nameBytes As Byte() = BVarChar(name)
-                        WriteEnvChange(w, 1, nameBytes, BVarChar(""))
+                        WriteEnvChange(w, 1, BVarChar(name), BVarChar(""))
                         Dim program As Byte() = BVarChar("SqlServer")
                         w.Write(CByte(&HAD))
                         w.Write(CShort(10 + program.Length))
@@ -63,9 +61,7 @@ Module TdsServer
                         Try
                             RunBatch(w, db, Encoding.Unicode.GetString(data, headers, data.Length - headers))
                         Catch ex As SqliteException
-                            w = New BinaryWriter(New MemoryStream)
                             WriteError(w, 50000, 16, ex.Message)
-                            WriteDone(w, 2, 0)
                         End Try
                     Case &HE ' transaction manager request: 5 begin, 7 commit, 8 rollback
                         Dim request As Integer = BitConverter.ToUInt16(data, BitConverter.ToInt32(data, 0))
@@ -85,6 +81,7 @@ Module TdsServer
                 Send(s, w)
             Loop
         Catch ex As Exception
+            ' A client that breaks off or sends what this stand-in does not know is dropped.
         Finally
             If db IsNot Nothing Then db.Close()
             client.Close()
@@ -175,6 +172,7 @@ Module TdsServer
         w.Write(count)
     End Sub
 
+    ''' <summary>Writes an ERROR token and the DONE that ends the request with it.</summary>
     Private Sub WriteError(ByVal w As BinaryWriter, ByVal number As Integer, ByVal severity As Byte, ByVal message As String)
         Dim text As Byte() = Encoding.Unicode.GetBytes(message)
         Dim server As Byte() = BVarChar("SqlServer")
@@ -188,6 +186,7 @@ Module TdsServer
         w.Write(server)
         w.Write(CByte(0))
         w.Write(1)
+        WriteDone(w, 2, 0)
     End Sub
 
     ''' <summary>Reads one whole message, all its packets; returns its type, or -1 when the client has gone.</summary>
