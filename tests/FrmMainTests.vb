@@ -24,8 +24,8 @@ Public Class FrmMainTests
 
     ''' <summary>Stops the answering timer, so that it cannot take the next test's message boxes, and drops the form unasked.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        Answerer.Dispose()
-        Form.Dispose()
+        Answerer?.Dispose()
+        Form?.Dispose()
     End Sub
 
     Private Function Control(ByVal name As String) As Object
