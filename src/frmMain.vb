@@ -137,11 +137,13 @@ Public Class frmMain
     ''' <summary>
     ''' Moves every reference to the old VAT id over to the new one, in articles, company options
     ''' and fiscal printer departments. All the updates share one transaction, so none of them
-    ''' becomes permanent unless Commit is reached.
+    ''' becomes permanent unless Commit is reached; a failure rolls it back and closes the connection.
     ''' </summary>
     Private Sub btnStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStart.Click
         Dim H As New nxQsGestioneErrori.Interfaccia
         Dim CurApp As Cursor = System.Windows.Forms.Cursor.Current
+        Dim oCN As System.Data.SqlClient.SqlConnection = Nothing
+        Dim myTransaction As System.Data.SqlClient.SqlTransaction = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
             ' A connection that failed to load leaves both rate lists empty, so this check also
@@ -157,10 +159,10 @@ Public Class frmMain
                 Exit Sub
             End If
 
-            Dim oCN As New System.Data.SqlClient.SqlConnection(cnnString)
+            oCN = New System.Data.SqlClient.SqlConnection(cnnString)
 
             oCN.Open()
-            Dim myTransaction As System.Data.SqlClient.SqlTransaction = oCN.BeginTransaction
+            myTransaction = oCN.BeginTransaction
 
             '************** reperisce parametro e connessione selezionata sulla combo
             Dim intIdFromIva As Integer = cmbFromIVA.SelectedValue
@@ -363,6 +365,9 @@ Public Class frmMain
             imgUpdate2Wrong.Visible = False
             MsgBox("Nuove impostazioni salvate")
         Catch ex As Exception
+            ' A transaction that the server has already ended has no connection left.
+            If Not IsNothing(myTransaction) AndAlso Not IsNothing(myTransaction.Connection) Then myTransaction.Rollback()
+            If Not IsNothing(oCN) Then oCN.Close()
             imgUpdate1OK.Visible = False
             imgUpdate2OK.Visible = False
             imgUpdate1Wrong.Visible = True

@@ -184,6 +184,8 @@ Public Class FrmMainTests
         Assert.Contains("rep20", Messages.Last())
         Assert.Equal("False,False,True,True", Icons())
         Assert.Equal("1,2,2;2,4,4;3,3,2", Rows(database, "select idArticolo, IdIvaVendita, IdIvaAcquisto from Articolo order by idArticolo"))
+        ' The failed run holds no lock: another connection can write at once.
+        Execute(database, "update Articolo set IdIvaVendita = 4 where idArticolo = 1")
     End Sub
 
     <Fact>
