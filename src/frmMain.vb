@@ -36,9 +36,9 @@ Public Class frmMain
             Dim oNx As New nxwkdbInterface.nxwkdbInterface
             Dim InternalUserName As String = nxwkdbInterface.nxwkdbInterface.GetUserNameWindows
             ' Static locals keep their values between calls. The XML is read only on the first
-            ' successful call, and later calls reuse _done for the lookup below.
-            Static _done As New DataSet
-            Static _sort As DataView
+            ' successful call, and later calls reuse dsConfigurazione for the lookup below.
+            Static dsConfigurazione As New DataSet
+            Static dvConnessioni As DataView
 
             If cmbConnessione.Items.Count = 0 Then
                 If Not (IO.File.Exists(My.Application.Info.DirectoryPath & "\configurazioneWL.xml")) Then
@@ -47,15 +47,15 @@ Public Class frmMain
                     Exit Sub
                 End If
 
-                _done.ReadXml(My.Application.Info.DirectoryPath & "\configurazioneWL.xml")
-                _sort = _done.Tables(0).DefaultView
+                dsConfigurazione.ReadXml(My.Application.Info.DirectoryPath & "\configurazioneWL.xml")
+                dvConnessioni = dsConfigurazione.Tables(0).DefaultView
                 ' Apostrophes are doubled so that the user name stays a single literal in the
                 ' filter expression.
-                _sort.RowFilter = "Utente = " & "'" & Replace(InternalUserName, "'", "''") & "'"
+                dvConnessioni.RowFilter = "Utente = " & "'" & Replace(InternalUserName, "'", "''") & "'"
                 ' The row with the highest DefaultValue comes first, so it is the one selected at
                 ' start.
-                _sort.Sort = "DefaultValue DESC"
-                cmbConnessione.DataSource = _sort
+                dvConnessioni.Sort = "DefaultValue DESC"
+                cmbConnessione.DataSource = dvConnessioni
                 cmbConnessione.DisplayMember = "Descrizione"
                 cmbConnessione.ValueMember = "DbName"
             End If
@@ -85,7 +85,7 @@ Public Class frmMain
 
             ' The same table and user filter feed the combo, so a selected entry has at least one
             ' matching row here.
-            Dim oRow() As DataRow = _done.Tables(0).Select("Utente = " & "'" & Replace(InternalUserName, "'", "''") & "'" & " and Descrizione = " & "'" & Replace(cmbConnessione.Text, "'", "''") & "'" & " and DbName = " & "'" & cmbConnessione.SelectedValue & "'")
+            Dim oRow() As DataRow = dsConfigurazione.Tables(0).Select("Utente = " & "'" & Replace(InternalUserName, "'", "''") & "'" & " and Descrizione = " & "'" & Replace(cmbConnessione.Text, "'", "''") & "'" & " and DbName = " & "'" & cmbConnessione.SelectedValue & "'")
             ' Uses Windows authentication; the connect timeout is 120 seconds.
             cnnString = "server=" & oRow(0).Item("ServerName") & ";database=" & oRow(0).Item("DbName") & ";integrated security=SSPI;persist security info=True;workstation id=" & Environment.MachineName & ";packet size=4096" & ";connect timeout = 120"
             Dim cn1 As New SqlClient.SqlConnection(cnnString)
