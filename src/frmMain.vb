@@ -31,7 +31,6 @@ Public Class frmMain
     ''' selected connection. It runs on load and on each user change of connection.
     ''' </summary>
     Private Sub CaricaCombo()
-        Dim H As New nxQsGestioneErrori.Interfaccia
         Try
             Dim oNx As New nxwkdbInterface.nxwkdbInterface
             Dim InternalUserName As String = nxwkdbInterface.nxwkdbInterface.GetUserNameWindows
